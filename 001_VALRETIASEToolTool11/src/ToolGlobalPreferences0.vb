@@ -3,7 +3,7 @@
 ''' but this string cannot without breaking existing files.
 ''' </summary>
 <System.Xml.Serialization.XmlRoot("SymbColectionProperties0")> _
-Friend Class ToolGlobalPreferences0
+Public Class ToolGlobalPreferences0
 
     Public Sub New()
         ' Interactive is the default; Model reads the symbols from the 3D file properties named by

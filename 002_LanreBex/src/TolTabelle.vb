@@ -357,6 +357,7 @@ Module TolTabelle
                         If Not SETolInfo Is Nothing Then
                             If SETolInfo.HasHoleShaftClass Then
                                 SETolInfo = New SEDimTolInfo(ThisDim, True, SEDimTolInfo.ToleranceClassReadMode.HoleOption)
+                                TolList.Add(SETolInfo)
                             End If
                         End If
                     End If
@@ -366,6 +367,7 @@ Module TolTabelle
                         If Not SETolInfo Is Nothing Then
                             If SETolInfo.HasHoleShaftClass Then
                                 SETolInfo = New SEDimTolInfo(ThisDim, True, SEDimTolInfo.ToleranceClassReadMode.HoleOption)
+                                TolList.Add(SETolInfo)
                             End If
                         End If
                     End If
@@ -519,7 +521,7 @@ Module TolTabelle
             Dim StartX As Double = 0
             Dim StartY As Double = 0
             AutoDoc.GetAutoDockPosition(ThisSheet, TabAttributes, TableX, TableY, _
-                                        TCmd.SETable(DimCount), TCmd.SETable.Width)
+                                        TCmd.SETable.Height(DimCount), TCmd.SETable.Width)
         Else
             ' Tabelle soll an fester Position eingefügt werden!
             Dim Setup As SheetSetup = ThisSheet.SheetSetup
