@@ -55,3 +55,23 @@ Friend Module Helpers
     End Function
 
 End Module
+
+Friend Module TableHelpers
+
+    Friend Function Boxes(Source As TextBoxes) As IEnumerable(Of TextBox)
+        Return Enumerable.Range(1, Source.Count).Select(Function(i) Source.Item(i)).ToList()
+    End Function
+
+    ''' <summary>The texts of the boxes row by row from the top, each row from the left.</summary>
+    Friend Function Rows(Source As IEnumerable(Of TextBox)) As String()
+        Return Source.GroupBy(Function(b) Math.Round(b.Y, 6)).OrderByDescending(Function(g) g.Key).
+            Select(Function(g) String.Join(" | ", g.OrderBy(Function(b) b.X).Select(Function(b) b.Text.Replace(vbLf, " ")))).ToArray()
+    End Function
+
+    ''' <summary>Left, bottom, right and top of the boxes, in mm.</summary>
+    Friend Function Extent(Source As IEnumerable(Of TextBox)) As Double()
+        Return {Source.Min(Function(b) b.X), Source.Min(Function(b) b.Y), Source.Max(Function(b) b.X + b.Width),
+                Source.Max(Function(b) b.Y + b.Height)}.Select(Function(v) Math.Round(v * 1000, 2)).ToArray()
+    End Function
+
+End Module

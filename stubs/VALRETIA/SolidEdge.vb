@@ -182,8 +182,8 @@ Namespace VALRETIA.SolidEdge.Basic
 
         Private Shared Function Deviation(Dev As Double?) As String
             If Not Dev.HasValue Then Return ""
-            Dim Rounded As Double = Math.Round(Dev.Value, ToleranceDecimals)
-            Return If(Rounded = 0, "0", If(Rounded > 0, "+", "") & FormatNumber(Rounded, ToleranceDecimals, True))
+            Dim Text As String = FormatNumber(Math.Abs(Dev.Value), ToleranceDecimals, True)
+            Return If(Num(Text) = 0, "0", If(Dev.Value > 0, "+", "-") & Text)
         End Function
 
         Private Function Limit(Dev As Double?) As String
