@@ -21,8 +21,6 @@ Public Class ToleranceTableTests
     Public Sub New()
         VALRETIATool.ToolOptions = New ToolOptions(Of TolTablePreferences)(TempSettingsFile())
         Prefs = VALRETIATool.ToolOptions.GlobalConfig
-        TolTabelle.FoundSheetOptions = False
-        TolTabelle.FoundBackgroundSheetOptions = False
     End Sub
 
     Private Function TableBoxes(Optional OnSheet As Sheet = Nothing) As IEnumerable(Of TextBox)
@@ -126,9 +124,11 @@ Public Class ToleranceTableTests
     <Fact>
     Public Sub SettingsOnTheSheetComeBeforeThoseOnTheBackground()
         TolTablePreferences.SavePasTabAttributes(Sheet.Background, New TolTablePreferences With {.TabellenForm = TolTablePreferences.TableForm.Limits})
-        Command.DrawTable()
-        Assert.Equal("Maß | Grenzmaße", Table()(0))
-        Assert.False(TolTablePreferences.HasPasTabAttributes(Sheet))
+        For Each Time In {1, 2}
+            Command.DrawTable()
+            Assert.Equal("Maß | Grenzmaße", Table()(0))
+            Assert.False(TolTablePreferences.HasPasTabAttributes(Sheet))
+        Next
 
         TolTablePreferences.SavePasTabAttributes(Sheet, New TolTablePreferences With {.TabellenForm = TolTablePreferences.TableForm.UpperLower})
         Command.DrawTable()

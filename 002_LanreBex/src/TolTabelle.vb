@@ -184,9 +184,9 @@ Module TolTabelle
                 Select Case Sce.Type
                     Case SheetSectionTypeConstants.igWorkingSection
                         SheetName = _CurrentSheet.Name
-                        If TolTablePreferences.HasPasTabAttributes(_CurrentSheet) Then
+                        FoundSheetOptions = TolTablePreferences.HasPasTabAttributes(_CurrentSheet)
+                        If FoundSheetOptions Then
                             SaveLocation = PasTabSaveLocation.OnSheet
-                            FoundSheetOptions = True
                             GetSavedPassTabAttributes = TolTablePreferences.ReadPasTabAttributes(_CurrentSheet)
                         End If
                         BackgroudSheetName = ""
@@ -196,9 +196,7 @@ Module TolTabelle
                                 BackgroudSheetName = BkgSheet.Name
                                 FoundBackgroundSheetOptions = TolTablePreferences.HasPasTabAttributes(BkgSheet)
                                 ' Settings on the sheet take precedence, and the background sheet
-                                ' is only read when the sheet has none. FoundSheetOptions is a
-                                ' module field that is not reset here, so a True left from an
-                                ' earlier call also skips the background read.
+                                ' is only read when the sheet has none.
                                 If Not FoundSheetOptions And FoundBackgroundSheetOptions Then
                                     SaveLocation = PasTabSaveLocation.OnBackgroundSheet
                                     GetSavedPassTabAttributes = TolTablePreferences.ReadPasTabAttributes(BkgSheet)
