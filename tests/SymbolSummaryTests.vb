@@ -203,11 +203,16 @@ Public Class SymbolSummaryTests
             Serializer.Serialize(Writer, Old)
         End Using
 
-        Dim Read As ToolGlobalPreferences = VALRETIATool.LoadOptions(File).GlobalConfig
+        Dim Options = VALRETIATool.LoadOptions(File)
+        Dim Read As ToolGlobalPreferences = Options.GlobalConfig
         Assert.Equal(ToolGlobalPreferences.GeneralDataSource.Model, Read.DataSourceForGeneralData)
         Assert.Equal({"gedreht"}, Read.ListProductionMethod)
         Assert.Equal(0.25, Read.StartPos.LookupByPaperSize(ToolGlobalPreferences.PaperSize.IsoA3Wide).StartX)
         Assert.Equal(1, Read.FilePrefsVersion)
+
+        ' Saved in the current format, the upgraded settings keep their version.
+        Options.Save()
+        Assert.Equal(1, VALRETIATool.LoadOptions(File).GlobalConfig.FilePrefsVersion)
     End Sub
 
 End Class

@@ -66,17 +66,20 @@ Friend Module ModuleDrawSymbols
 
         '' create and save the diff group start offset
         Dim StartPointNewGroup As Point2D = oGroupUtil.GetSymbolGroupPosition(ThisSheet)
-        ' This is the offset from the new group's minimum corner to the start point. For example,
-        ' start (0.100, 0.050) and corner (0.097, 0.046) give (0.003, 0.004); the next run adds it
-        ' to the corner found then.
-        Dim DiffPoint2D As Point2D = New Point2D()
-        DiffPoint2D.X = StartPoint.X - StartPointNewGroup.X
-        DiffPoint2D.Y = StartPoint.Y - StartPointNewGroup.Y
+        ' With no group drawn there is no corner, and no offset is saved.
+        If StartPointNewGroup IsNot Nothing Then
+            ' This is the offset from the new group's minimum corner to the start point. For example,
+            ' start (0.100, 0.050) and corner (0.097, 0.046) give (0.003, 0.004); the next run adds it
+            ' to the corner found then.
+            Dim DiffPoint2D As Point2D = New Point2D()
+            DiffPoint2D.X = StartPoint.X - StartPointNewGroup.X
+            DiffPoint2D.Y = StartPoint.Y - StartPointNewGroup.Y
 
-        VALRETIATool.ToolOptions.SaveAttributesToSheet(Of Point2D)(ThisSheet, _
-                                            "SymColDefault", _
-                                            "SymbolPosDiff", _
-                                            DiffPoint2D)
+            VALRETIATool.ToolOptions.SaveAttributesToSheet(Of Point2D)(ThisSheet, _
+                                                "SymColDefault", _
+                                                "SymbolPosDiff", _
+                                                DiffPoint2D)
+        End If
 
         ToolBase.ReleaseCOM(ThisSheet)
         GReadOptions = Nothing
@@ -193,7 +196,7 @@ Friend Module ModuleDrawSymbols
 
                 Next i
                 '' add Last Bracket 
-                ThisStartPoint.X += -RangeX1 + Gap2
+                ThisStartPoint.X += -RangeX1
                 createTextBoxAddtoGroup(thisSheet, symbolGroup, ")", 0.0065, ThisStartPoint, PlaceholderTextSize, TextX2)
             End If
 
@@ -245,6 +248,9 @@ Friend Module ModuleDrawSymbols
         a(0).Range(RangeX1, RangeY1, RangeX2, RangeY2)
         ThisRange = New Area2D(RangeX1, RangeY1, RangeX2, RangeY2)
         Width = RangeX2 - RangeX1
+
+        ToolBase.ReleaseCOM(a(0))
+        ToolBase.ReleaseCOM(Textboxes)
 
     End Sub
 

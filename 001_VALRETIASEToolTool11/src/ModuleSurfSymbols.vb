@@ -31,14 +31,13 @@ Friend Module ModuleSurfSymbols
 
                 ''' prechecks
                 If si IsNot Nothing Then
-                    ' If ReadValues throws, the partly filled oSSymbol is still filtered and may
-                    ' be added.
+                    ' If ReadValues throws, the partly filled oSSymbol is skipped.
                     Try
                         ''-- read the symbol data to a SurfceFinishSymbol (= a simplefied Object)
                         oSSymbol = New SurfFinishSymb
                         oSSymbol.ReadValues(si)
                     Catch ex As Exception
-
+                        Continue For
                     Finally
                         ToolBase.ReleaseCOM(si)
                     End Try

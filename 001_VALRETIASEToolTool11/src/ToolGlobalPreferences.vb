@@ -44,7 +44,7 @@ Public Class ToolGlobalPreferences
     ''' <summary>
     ''' Version of these preferences = 1, do NOT change
     ''' </summary>
-    <DefaultValue(1)>
+    <DefaultValue(0)>
     <DisplayName("FilePrefsVersion")>
     <Description("Version of these preferences = 1, do NOT change")>
     <Category("Class")>
