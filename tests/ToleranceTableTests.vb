@@ -143,6 +143,17 @@ Public Class ToleranceTableTests
         Dim Read As TolTablePreferences = TolTablePreferences.ReadPasTabAttributes(Sheet)
         Assert.Equal({Position.BottomLeft, 0.007, 1}, {Read.SelectPos, Read.CellHeight, Read.FilePrefsVersion})
 
+        ' The older format's pair lists are written with their keys and values, and read back (its
+        ' WPF filter and form have no member 0, so they are set for the writer).
+        Dim Old As New TolTablePreferences0 With {.FilterWPF = TolTablePreferences0.DimFilterConstants.OnlyClasses,
+                                                  .TabellenFormWPF = TolTablePreferences0.TableForm.Limits}
+        Old.Decimals.Add(New TolTablePreferences0.SerializablePair(Of Integer, String) With {.Key = 2, .Value = "0.01"})
+        Dim Writer As New IO.StringWriter
+        Call New Xml.Serialization.XmlSerializer(GetType(TolTablePreferences0)).Serialize(Writer, Old)
+        Dim Pair = TolTablePreferences0.FromXmlString(Writer.ToString()).Decimals.Single()
+        Assert.Equal(2, Pair.Key)
+        Assert.Equal("0.01", Pair.Value)
+
         Command.DrawTable()
         Assert.Equal({5, 5}, Extent(TableBoxes()).Take(2))
         Command.DeleteTable()

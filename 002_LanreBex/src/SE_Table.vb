@@ -47,8 +47,8 @@ Friend Class SE_Table
         ' Each list holds candidate names. The setters below split a ";"-separated value into
         ' separate entries. LayerName and GroupName return only the first entry, while DeleteTable
         ' tries all of them.
-        _SingleLangLayerNames = New List(Of String) From {"Passmaß;Passmass"}
-        _MultiLangGroupNames = New List(Of String) From {"ToleranceTable;Passmass-Tabelle"}
+        _SingleLangLayerNames = New List(Of String) From {"Passmaß", "Passmass"}
+        _MultiLangGroupNames = New List(Of String) From {"ToleranceTable", "Passmass-Tabelle"}
     End Sub
 
 #Region "Properties"

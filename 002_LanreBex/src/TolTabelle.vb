@@ -376,7 +376,9 @@ Module TolTabelle
                 ' Any other filter value adds nothing, so the table stays empty.
                 Case Else
             End Select
+            ToolBase.ReleaseCOM(ThisDim)
         Next d
+        ToolBase.ReleaseCOM(TheseDims)
 
         Return TolList
     End Function

@@ -45,9 +45,11 @@ Public Class TolTablePreferences0
     ''' <summary>
     ''' Because of Flags, values are tested bitwise. TolerancesLimits is 1 Or 2, and UpperLower
     ''' (5) is 1 Or 4, so a bit test for Tolerances or ToleranceUpperLower also matches
-    ''' UpperLower.
+    ''' UpperLower. The pair lists below also name TolTablePreferences.TableForm, so the XML type
+    ''' name is set apart from that one, which the XML serializer would otherwise refuse.
     ''' </summary>
     <Flags()> _
+    <XmlType("TableForm0")> _
     Enum TableForm
         Tolerances = 1
         Limits = 2
@@ -81,8 +83,10 @@ Public Class TolTablePreferences0
 
     ''' <summary>
     ''' The serializer writes enum members by name, so renaming any member in this class makes
-    ''' older saved XML fail to load. Justify is 16, not 4.
+    ''' older saved XML fail to load. Justify is 16, not 4. The XML type name is set apart from
+    ''' TolTablePreferences.SETextHzAlignment, as for TableForm.
     ''' </summary>
+    <XmlType("SETextHzAlignment0")> _
     Public Enum SETextHzAlignment
         TextHzAlignLeft = 0
         TextHzAlignCenter = 1
@@ -106,6 +110,15 @@ Public Class TolTablePreferences0
 #End Region
 
     ''' <summary>
+    ''' A key and its value for the lists below. KeyValuePair's Key and Value are read-only, so the
+    ''' XML serializer would write neither and read back empty pairs.
+    ''' </summary>
+    Public Class SerializablePair(Of TKey, TValue)
+        Public Property Key As TKey
+        Public Property Value As TValue
+    End Class
+
+    ''' <summary>
     ''' The XML serializer requires a public parameterless constructor.
     ''' </summary>
     Public Sub New()
@@ -122,11 +135,11 @@ Public Class TolTablePreferences0
     Public Property LangList As New List(Of String)
 
     <Browsable(False)> _
-    Public Property Decimals As New List(Of KeyValuePair(Of Integer, String))
+    Public Property Decimals As New List(Of SerializablePair(Of Integer, String))
 
     <DisplayName("LineWidthList")> _
     <Browsable(False)> _
-    Public Property LineWidthList As New List(Of KeyValuePair(Of String, Double))
+    Public Property LineWidthList As New List(Of SerializablePair(Of String, Double))
 
     <Browsable(False)> _
     Public Property FontList As New List(Of String)
@@ -136,10 +149,10 @@ Public Class TolTablePreferences0
     ''' this class.
     ''' </summary>
     <Browsable(False)> _
-    Public Property AlignmentList As New List(Of KeyValuePair(Of TolTablePreferences.SETextHzAlignment, String))
+    Public Property AlignmentList As New List(Of SerializablePair(Of TolTablePreferences.SETextHzAlignment, String))
 
     <Browsable(False)> _
-    Public Property TableColumnsList As New List(Of KeyValuePair(Of TolTablePreferences.TableForm, String))
+    Public Property TableColumnsList As New List(Of SerializablePair(Of TolTablePreferences.TableForm, String))
 
     <Browsable(False)> _
     Public Property SampleDataArray As New List(Of List(Of String))
