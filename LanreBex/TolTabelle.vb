@@ -37,11 +37,11 @@ Module TolTabelle
         _CurrentDraft = VALRETIATool.SEApplication.ActiveDocument
         _UOMmm = _CurrentDraft.UnitsOfMeasure
         _UOMOriginalUnit = _UOMmm.Item(SolidEdgeConstants_VALRETIA.UnitTypeConstants.igUnitDistance).Units
-        ' InitObjects switches the document's distance unit to 17 for the whole session. The
-        ' previous unit is read in the line above, before the switch, so that ReleaseObjects can
-        ' put it back. If ReleaseObjects is never called, the document keeps unit 17.
-        If _UOMmm.Item(SolidEdgeConstants_VALRETIA.UnitTypeConstants.igUnitDistance).Units <> 17 Then ' igUnitMillimeter
-            _UOMmm.Item(SolidEdgeConstants_VALRETIA.UnitTypeConstants.igUnitDistance).Units = 17 ' igUnitMillimeter
+        ' InitObjects switches the document's distance unit to millimetres for the whole session.
+        ' The previous unit is read in the line above, before the switch, so that ReleaseObjects
+        ' can put it back. If ReleaseObjects is never called, the document keeps millimetres.
+        If _UOMmm.Item(SolidEdgeConstants_VALRETIA.UnitTypeConstants.igUnitDistance).Units <> DistanceUnitConstants.igUnitMillimeter Then
+            _UOMmm.Item(SolidEdgeConstants_VALRETIA.UnitTypeConstants.igUnitDistance).Units = DistanceUnitConstants.igUnitMillimeter
         End If
         _CurrentSheet = _CurrentDraft.ActiveSheet
 

@@ -233,7 +233,7 @@ Friend Module ModuleDrawSymbols
         a(0).Edit.UnderLine = False
         a(0).TextScale = 1
         a(0).Text = strTextContent
-        a(0).PlacementType = 2 'SolidEdgeFrameworkSupport_VALRETIA.TextPlacementTypeConstants.igBaseline
+        a(0).PlacementType = SolidEdgeFrameworkSupport_VALRETIA.TextPlacementTypeConstants.seTextPlacementBaseline
         a(0).Edit.Font = "Arial"
         a(0).Edit.TextSize = dTextSize
         ' Position the text box.
