@@ -317,11 +317,10 @@ Module TolTabelle
 		Dim SEClassesFile As Object
 		Dim MsgNo As Integer
 		Dim ConvertErrorDim As String
-		Dim DimInfo As New System.Text.StringBuilder
 
 		TolList = New DimTolList
 		Try
-			TheseDims = CType(ThisSheet.Dimensions, SolidEdgeFrameworkSupport_VALRETIA.Dimensions)
+			TheseDims = ThisSheet.Dimensions
 			DimensionCount = TheseDims.Count
 		Catch ex As Exception
 			' Keine Bemaßungen vorhanden!?!
@@ -518,8 +517,6 @@ Module TolTabelle
         Dim TableY As Double
 
         If TabAttributes.TablePreferences.AutoAlign Then
-            Dim StartX As Double = 0
-            Dim StartY As Double = 0
             AutoDoc.GetAutoDockPosition(ThisSheet, TabAttributes, TableX, TableY, _
                                         TCmd.SETable.Height(DimCount), TCmd.SETable.Width)
         Else
@@ -597,7 +594,7 @@ Module TolTabelle
 			' All five cells are always filled, and the Show flags from PrepareTable decide which
 			' columns appear. Cells 1 and 4 hold the upper and lower values as two lines split by
 			' vbLf.
-			row.RowCells(0).Text = CType(DInfo, VALRETIA.SolidEdge.Basic.SEDimInfo).DimValueDisplayed & " " & DInfo.Class
+			row.RowCells(0).Text = DInfo.DimValueDisplayed & " " & DInfo.Class
 			row.RowCells(1).Text = DInfo.UpperTolString & vbLf & DInfo.LowerTolString
 			row.RowCells(1).IsHalf = True
 			row.RowCells(2).Text = DInfo.UpperLimitString
@@ -651,7 +648,7 @@ Module TolTabelle
 
         Try
             ' Textfeld ermitteln für angegebenen Text
-            TheseTextBoxes = CType(_CurrentSheet.TextBoxes, SolidEdgeFrameworkSupport_VALRETIA.TextBoxes)
+            TheseTextBoxes = _CurrentSheet.TextBoxes
             TestTextBox = TheseTextBoxes.Add(0, 0, 0)
             TestTextBoxEdit = TestTextBox.Edit
             TestTextBoxEdit.Font = Schriftart
@@ -694,9 +691,7 @@ Module TolTabelle
 
     Public Function ParseLength(ByVal Text As String) As Double
         Try
-            Dim RetVal As Double = 0
-            RetVal = _UOMmm.ParseUnit(SolidEdgeConstants_VALRETIA.UnitTypeConstants.igUnitDistance, Text)
-            Return RetVal
+            Return _UOMmm.ParseUnit(SolidEdgeConstants_VALRETIA.UnitTypeConstants.igUnitDistance, Text)
         Catch ex As Exception
             ' A parse failure returns 0, which looks the same as a parsed value of 0.
             Return 0
@@ -710,7 +705,7 @@ Module TolTabelle
 
 #Disable Warning BC42016
 		Dim sprachref As String = ToolBase.GetLanguageSource(My.Application.Info.DirectoryPath)
-		Dim Sprache As New VALRETIA.Framework.Text.NLS("ClsTab", lang, ToolBase.GetLanguageSource(My.Application.Info.DirectoryPath))
+		Dim Sprache As New VALRETIA.Framework.Text.NLS("ClsTab", lang, sprachref)
 		' A non-empty LastError means the language could not be loaded. Callers treat Nothing as
 		' "keep the current header texts".
 		If (Not Sprache.LastError = "") Then

@@ -753,11 +753,7 @@ Public Class TolTablePreferences
     ''' affecting the original.
     ''' </summary>
     Friend Function ShallowCopy() As TolTablePreferences
-        Dim NewCopy As TolTablePreferences
-
-        NewCopy = DirectCast(Me.MemberwiseClone(), TolTablePreferences)
-
-        Return NewCopy
+        Return DirectCast(Me.MemberwiseClone(), TolTablePreferences)
     End Function
 
     ''' <summary>
@@ -796,8 +792,8 @@ Public Class TolTablePreferences
 
         ' A sheet with no attributes in this list returns Nothing without reading the named
         ' attribute.
-        If SeAttr.AttributesCount(DirectCast(DftSheet, Object)) > 0 Then
-            Dim str As String = SeAttr.GetAttributeByName(DirectCast(DftSheet, Object), ATTR_NAME_TOL_TAB)
+        If SeAttr.AttributesCount(DftSheet) > 0 Then
+            Dim str As String = SeAttr.GetAttributeByName(DftSheet, ATTR_NAME_TOL_TAB)
 
             ' The current format is tried first. A root element other than TolTableProperties1, or
             ' malformed XML, makes Deserialize throw, and the text then goes to the older-format
@@ -839,7 +835,7 @@ Public Class TolTablePreferences
         str = NewTabPreferences.ToXmlString
 
         ' The attribute holds the whole settings object as one XML string.
-        SeAttr.SetAttributeByName(DirectCast(DftSheet, Object), ATTR_NAME_TOL_TAB, str)
+        SeAttr.SetAttributeByName(DftSheet, ATTR_NAME_TOL_TAB, str)
     End Sub
 
     Friend Shared Function FromXmlString(ByVal serialString As String) As TolTablePreferences
@@ -884,8 +880,8 @@ Public Class TolTablePreferences
         'Std settings
         SeAttr.AttributeListName = ATTR_LIST_NAME
 
-        Return SeAttr.AttributesCount(DirectCast(DftSheet, Object)) > 0 AndAlso
-            SeAttr.IsAttributePresent(DirectCast(DftSheet, Object), ATTR_NAME_TOL_TAB, IDAttr)
+        Return SeAttr.AttributesCount(DftSheet) > 0 AndAlso
+            SeAttr.IsAttributePresent(DftSheet, ATTR_NAME_TOL_TAB, IDAttr)
     End Function
 
 

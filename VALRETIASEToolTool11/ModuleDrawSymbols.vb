@@ -101,8 +101,6 @@ Friend Module ModuleDrawSymbols
                                     Gap1 As Double, _
                                     Gap2 As Double)
 
-        Dim Symbol As SolidEdgeFrameworkSupport_VALRETIA.SurfaceFinishSymbols = Nothing
-
         ' Get the symbol group.
         Dim symbolGroup As SolidEdgeFrameworkSupport_VALRETIA.Group = Nothing
 
@@ -242,11 +240,9 @@ Friend Module ModuleDrawSymbols
         ' Insert the text box in the group.
         oThisGroup.AddToGroup(1, a)
 
-        Dim ThisRange As Area2D
         Dim RangeX2, RangeX1, RangeY2, RangeY1 As Double
         ' Measured after text, font and size are set, so Width reflects the final box.
         a(0).Range(RangeX1, RangeY1, RangeX2, RangeY2)
-        ThisRange = New Area2D(RangeX1, RangeY1, RangeX2, RangeY2)
         Width = RangeX2 - RangeX1
 
         ToolBase.ReleaseCOM(a(0))
@@ -284,33 +280,31 @@ Friend Module ModuleDrawSymbols
         ' Insert the point in the group.
         oThisGroup.AddToGroup(1, a)
 
-        Dim ThisRange As Area2D
-        Dim t As SurfFinishSymb = ThisSymbol
         b(0) = Symbol.AddByTerminator(a(0), Start.X, Start.Y, 0, True)
         b(0).Leader = False
 
         '' fill data from object
-        b(0).SurfaceFinishSymbol = t.SurfaceFinishSymbol
+        b(0).SurfaceFinishSymbol = ThisSymbol.SurfaceFinishSymbol
         ' A sampling length alone goes to Requirements, and a cutoff alone is written as is. Only
         ' when both are present are they written to their own fields.
-        If t.SamplingLength = "" Then
-            If t.RoughnessWidthCutOff <> "" Then
-                b(0).RoughnessWidthCutOff = t.RoughnessWidthCutOff
+        If ThisSymbol.SamplingLength = "" Then
+            If ThisSymbol.RoughnessWidthCutOff <> "" Then
+                b(0).RoughnessWidthCutOff = ThisSymbol.RoughnessWidthCutOff
             End If
-        ElseIf t.RoughnessWidthCutOff = "" Then
-            b(0).Requirements = t.SamplingLength
+        ElseIf ThisSymbol.RoughnessWidthCutOff = "" Then
+            b(0).Requirements = ThisSymbol.SamplingLength
         Else
-            b(0).SamplingLength = t.SamplingLength
-            b(0).RoughnessWidthCutOff = t.RoughnessWidthCutOff
+            b(0).SamplingLength = ThisSymbol.SamplingLength
+            b(0).RoughnessWidthCutOff = ThisSymbol.RoughnessWidthCutOff
         End If
 
         ' Empty strings are not written, leaving those fields as created.
-        If t.ProductionMethod <> "" Then b(0).ProductionMethod = t.ProductionMethod
-        If t.MaximumRoughnessValue <> "" Then b(0).MaximumRoughnessValue = t.MaximumRoughnessValue
-        If t.MinimumRoughnessValue <> "" Then b(0).MinimumRoughnessValue = t.MinimumRoughnessValue
-        If t.MachiningAllowance <> "" Then b(0).MachiningAllowance = t.MachiningAllowance
+        If ThisSymbol.ProductionMethod <> "" Then b(0).ProductionMethod = ThisSymbol.ProductionMethod
+        If ThisSymbol.MaximumRoughnessValue <> "" Then b(0).MaximumRoughnessValue = ThisSymbol.MaximumRoughnessValue
+        If ThisSymbol.MinimumRoughnessValue <> "" Then b(0).MinimumRoughnessValue = ThisSymbol.MinimumRoughnessValue
+        If ThisSymbol.MachiningAllowance <> "" Then b(0).MachiningAllowance = ThisSymbol.MachiningAllowance
 
-        b(0).SurfaceLaySymbol = t.SurfaceLaySymbol
+        b(0).SurfaceLaySymbol = ThisSymbol.SurfaceLaySymbol
 
         ''-- set to defaultGroup Style for all Symbols
         b(0).Style.Font = VALRETIATool.ToolOptions.GlobalConfig.Font
@@ -323,11 +317,9 @@ Friend Module ModuleDrawSymbols
         ' font and height.
         b(0).Range(RangeX1, RangeY1, RangeX2, RangeY2)
 
-        ThisRange = New Area2D(RangeX1, RangeY1, RangeX2, RangeY2)
         Width = RangeX2 - RangeX1
         ' For example, Start.X 0.100 and left range edge 0.095 give DeltaX 0.005.
         DeltaX = Start.X - RangeX1
-        t = Nothing
 
         ToolBase.ReleaseCOM(Points)
         ToolBase.ReleaseCOM(Symbol)

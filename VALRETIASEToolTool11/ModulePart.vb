@@ -1,7 +1,5 @@
 Friend Module ModulePart
 
-    Private Property NameUngekennzOberflaechen As String
-
     ''' <summary>
     ''' Accepts only drawings with exactly one model link. An assembly link returns True without
     ''' reading properties when AllowAssemblyDrawings is set. IsAsmLink is True for an assembly link
@@ -60,7 +58,6 @@ Friend Module ModulePart
         ' These outputs are not used afterwards; only the Boolean result is returned.
         Dim UngekennzeichneteOberflaechen As String = ""
         Dim PlaceholderSymbols As List(Of String) = Nothing
-        Dim NamePlaceholderSymbol As String = ""
 
         Dim sResult As Boolean = getUngekennzeichneteOberflaechen(CType(objModelLink.ModelDocument, SolidEdgeFramework_VALRETIA.SolidEdgeDocument), _
                                                               ToolNLS, _
@@ -104,9 +101,8 @@ Friend Module ModulePart
     End Function
 
     ''' <summary>
-    ''' Reads the two custom properties named by the arguments; the parameter
-    ''' NameUngekennzOberflaechen hides the module property of that name. After trimming,
-    ''' whitespace-only values count as empty.
+    ''' Reads the two custom properties named by the arguments. After trimming, whitespace-only
+    ''' values count as empty.
     ''' </summary>
     Private Function getUngekennzeichneteOberflaechen(objPart As SolidEdgeFramework_VALRETIA.SolidEdgeDocument, _
                                                       MyLang As VALRETIA.Framework.Text.NLS, _

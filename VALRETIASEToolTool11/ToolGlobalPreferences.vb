@@ -503,34 +503,34 @@ Public Class ToolGlobalPreferences
             ' The old format had separate landscape (_L) and portrait (_P) fields only for A4.
             ' Each lookup is checked for Nothing so that a missing entry is skipped instead of
             ' throwing.
-            Dim val As PaperSizeStartPoint = CType(Me.StartPos.LookupByPaperSize(PaperSize.IsoA4Wide), PaperSizeStartPoint)
+            Dim val As PaperSizeStartPoint = Me.StartPos.LookupByPaperSize(PaperSize.IsoA4Wide)
             If val IsNot Nothing Then
                 val.StartX = oldCon.PosX_A4_L
                 val.StartY = oldCon.PosY_A4_L
             End If
-            val = CType(Me.StartPos.LookupByPaperSize(PaperSize.IsoA4Tall), PaperSizeStartPoint)
+            val = Me.StartPos.LookupByPaperSize(PaperSize.IsoA4Tall)
             If val IsNot Nothing Then
                 val.StartX = oldCon.PosX_A4_P
                 val.StartY = oldCon.PosY_A4_P
             End If
             ' The old A3 to A0 fields had no orientation and are mapped to the Wide (landscape)
             ' entries only; the Tall entries for those sizes are not touched.
-            val = CType(Me.StartPos.LookupByPaperSize(PaperSize.IsoA3Wide), PaperSizeStartPoint)
+            val = Me.StartPos.LookupByPaperSize(PaperSize.IsoA3Wide)
             If val IsNot Nothing Then
                 val.StartX = oldCon.PosX_A3
                 val.StartY = oldCon.PosY_A3
             End If
-            val = CType(Me.StartPos.LookupByPaperSize(PaperSize.IsoA2Wide), PaperSizeStartPoint)
+            val = Me.StartPos.LookupByPaperSize(PaperSize.IsoA2Wide)
             If val IsNot Nothing Then
                 val.StartX = oldCon.PosX_A2
                 val.StartY = oldCon.PosY_A2
             End If
-            val = CType(Me.StartPos.LookupByPaperSize(PaperSize.IsoA1Wide), PaperSizeStartPoint)
+            val = Me.StartPos.LookupByPaperSize(PaperSize.IsoA1Wide)
             If val IsNot Nothing Then
                 val.StartX = oldCon.PosX_A1
                 val.StartY = oldCon.PosY_A1
             End If
-            val = CType(Me.StartPos.LookupByPaperSize(PaperSize.IsoA0Wide), PaperSizeStartPoint)
+            val = Me.StartPos.LookupByPaperSize(PaperSize.IsoA0Wide)
             If val IsNot Nothing Then
                 val.StartX = oldCon.PosX_A0
                 val.StartY = oldCon.PosY_A0

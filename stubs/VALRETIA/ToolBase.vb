@@ -35,18 +35,4 @@ Namespace VALRETIA.Framework.Geometry
         End Sub
     End Class
 
-    Public Class Area2D
-        Public Property X1 As Double
-        Public Property Y1 As Double
-        Public Property X2 As Double
-        Public Property Y2 As Double
-
-        Public Sub New(x1 As Double, y1 As Double, x2 As Double, y2 As Double)
-            Me.X1 = x1
-            Me.Y1 = y1
-            Me.X2 = x2
-            Me.Y2 = y2
-        End Sub
-    End Class
-
 End Namespace
