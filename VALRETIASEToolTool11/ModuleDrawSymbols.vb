@@ -109,13 +109,12 @@ Friend Module ModuleDrawSymbols
         Dim ThisStartPoint As Point2D = New Point2D(StartPoint)
         Dim objSymbolList As List(Of SurfFinishSymb)
 
-        ' RangeX2 receives the last symbol's width and RangeX1 its left overhang (insertion X
-        ' minus left range edge). TextX2 receives the last text box width.
-        Dim RangeX2, RangeX1, TextX2 As Double
+        ' The last symbol's width and left overhang (insertion X minus left range edge), and the
+        ' last text box's width.
+        Dim SymbolWidth, SymbolOverhang, TextWidth As Double
 
-        ' Passed as the Y offset of text above the cursor, not as a text height; "=" and "??" sit
-        ' 0.003 lower.
-        Dim PlaceholderTextSize As Double = 0.01
+        ' The text's Y offset above the cursor; "=" and "??" sit 0.003 lower.
+        Dim TextOffsetY As Double = 0.01
 
         '' create a new Group
         symbolGroup = GroupUtil.AddGroup(thisSheet)
@@ -123,12 +122,12 @@ Friend Module ModuleDrawSymbols
         ' If the group cannot be added, nothing is drawn.
         If symbolGroup IsNot Nothing Then
             '' add defaultsymbol 
-            createSymbolAddtoGroup(thisSheet, symbolGroup, DefaultSymbol, ThisStartPoint, RangeX2, RangeX1)
+            createSymbolAddtoGroup(thisSheet, symbolGroup, DefaultSymbol, ThisStartPoint, SymbolWidth, SymbolOverhang)
             Dim i, k As Integer
             ' Moves to the default symbol's right edge plus Gap1. For example, insertion 0.100 and
             ' range 0.095 to 0.115 give width 0.020 and overhang 0.005, so the new X is 0.115 +
             ' Gap1.
-            ThisStartPoint.X += RangeX2 - RangeX1 + Gap1
+            ThisStartPoint.X += SymbolWidth - SymbolOverhang + Gap1
 
             objSymbolList = colSymbols.Values.ToList
             ' Sorting by SurfFinishSymb's default comparison fixes the bracket order regardless of
@@ -137,15 +136,15 @@ Friend Module ModuleDrawSymbols
             ' With no remaining symbols, only the default symbol is drawn, without brackets.
             If objSymbolList.Count > 0 Then
                 '' add First Bracket 
-                createTextBoxAddtoGroup(thisSheet, symbolGroup, "(", 0.0065, ThisStartPoint, PlaceholderTextSize, TextX2)
+                createTextBoxAddtoGroup(thisSheet, symbolGroup, "(", 0.0065, ThisStartPoint, TextOffsetY, TextWidth)
                 ' The overhang added here is the last one measured. The next symbol's left edge
                 ' lands Gap2 after the bracket only if both overhangs are equal.
-                ThisStartPoint.X += TextX2 + RangeX1 + Gap2
+                ThisStartPoint.X += TextWidth + SymbolOverhang + Gap2
 
                 For i = 0 To objSymbolList.Count - 1
                     'Create symbol
-                    createSymbolAddtoGroup(thisSheet, symbolGroup, objSymbolList(i), ThisStartPoint, RangeX2, RangeX1)
-                    ThisStartPoint.X += RangeX2 + Gap2
+                    createSymbolAddtoGroup(thisSheet, symbolGroup, objSymbolList(i), ThisStartPoint, SymbolWidth, SymbolOverhang)
+                    ThisStartPoint.X += SymbolWidth + Gap2
 
                     thisSheet.Application.DoIdle()
 
@@ -153,9 +152,9 @@ Friend Module ModuleDrawSymbols
                     If objSymbolList(i).IsPlaceholder Then
 
                         ' Steps back to the symbol's right edge before the "=" text.
-                        ThisStartPoint.X += -RangeX1
-                        createTextBoxAddtoGroup(thisSheet, symbolGroup, "=", 0.005, ThisStartPoint, PlaceholderTextSize - 0.003, TextX2)
-                        ThisStartPoint.X += TextX2 + RangeX1 + Gap2
+                        ThisStartPoint.X += -SymbolOverhang
+                        createTextBoxAddtoGroup(thisSheet, symbolGroup, "=", 0.005, ThisStartPoint, TextOffsetY - 0.003, TextWidth)
+                        ThisStartPoint.X += TextWidth + SymbolOverhang + Gap2
 
                         ' An empty list gets a machining symbol with sampling length "Rz10". It is
                         ' added to the caller's list, so later placeholders in this loop find it
@@ -169,16 +168,16 @@ Friend Module ModuleDrawSymbols
                         For k = 0 To PlaceholderSymbols.Count - 1
                             If objSymbolList(i).PlaceholderKey = PlaceholderSymbols(k).PlaceholderKey Then
                                 'Create symbol
-                                createSymbolAddtoGroup(thisSheet, symbolGroup, PlaceholderSymbols(k), ThisStartPoint, RangeX2, RangeX1)
-                                ThisStartPoint.X += RangeX2 + Gap2
+                                createSymbolAddtoGroup(thisSheet, symbolGroup, PlaceholderSymbols(k), ThisStartPoint, SymbolWidth, SymbolOverhang)
+                                ThisStartPoint.X += SymbolWidth + Gap2
                                 Exit For
                             End If
                         Next
                         ' k equals Count only when the loop ran through without a key match; then
                         ' "??" stands in for the value.
                         If k = PlaceholderSymbols.Count Then
-                            createTextBoxAddtoGroup(thisSheet, symbolGroup, "??", 0.005, ThisStartPoint, PlaceholderTextSize - 0.003, TextX2)
-                            ThisStartPoint.X += TextX2 + RangeX1 + Gap2
+                            createTextBoxAddtoGroup(thisSheet, symbolGroup, "??", 0.005, ThisStartPoint, TextOffsetY - 0.003, TextWidth)
+                            ThisStartPoint.X += TextWidth + SymbolOverhang + Gap2
                         End If
                     End If
 
@@ -186,16 +185,16 @@ Friend Module ModuleDrawSymbols
                     If i < objSymbolList.Count - 1 Then
                         '' add Commas
                         If ShowCommas Then
-                            ThisStartPoint.X -= RangeX1
-                            createTextBoxAddtoGroup(thisSheet, symbolGroup, ",", 0.0065, ThisStartPoint, PlaceholderTextSize, TextX2)
-                            ThisStartPoint.X += RangeX1 + TextX2 + Gap2
+                            ThisStartPoint.X -= SymbolOverhang
+                            createTextBoxAddtoGroup(thisSheet, symbolGroup, ",", 0.0065, ThisStartPoint, TextOffsetY, TextWidth)
+                            ThisStartPoint.X += SymbolOverhang + TextWidth + Gap2
                         End If
                     End If
 
                 Next i
                 '' add Last Bracket 
-                ThisStartPoint.X += -RangeX1
-                createTextBoxAddtoGroup(thisSheet, symbolGroup, ")", 0.0065, ThisStartPoint, PlaceholderTextSize, TextX2)
+                ThisStartPoint.X += -SymbolOverhang
+                createTextBoxAddtoGroup(thisSheet, symbolGroup, ")", 0.0065, ThisStartPoint, TextOffsetY, TextWidth)
             End If
 
             ToolBase.ReleaseCOM(symbolGroup)
@@ -208,7 +207,7 @@ Friend Module ModuleDrawSymbols
     ''' <param name="ThisSheet">The sheet to create on</param>
     ''' <param name="oThisGroup">The group for this textbox</param>
     ''' <param name="strTextContent">Text to Create</param>
-    ''' <param name="dTextSize">Textbox Height</param>
+    ''' <param name="dTextSize">Text size</param>
     ''' <param name="Start">Start Point for the textbox</param>
     ''' <param name="OffsetY">y Offset from the Start Point</param>
     ''' <param name="Width">Returns the width of the just created textbox</param>
@@ -221,31 +220,31 @@ Friend Module ModuleDrawSymbols
                                    OffsetY As Double, _
                                    ByRef Width As Double)
 
-        ' AddToGroup takes a count and an array; only a(0) is filled and the count is 1.
-        Dim a(0 To 1) As SolidEdgeFrameworkSupport_VALRETIA.TextBox
+        ' AddToGroup takes a count and an array; only NewTextBoxes(0) is filled and the count is 1.
+        Dim NewTextBoxes(0 To 1) As SolidEdgeFrameworkSupport_VALRETIA.TextBox
         Dim Textboxes As SolidEdgeFrameworkSupport_VALRETIA.TextBoxes
 
         Textboxes = ThisSheet.TextBoxes
         ' Create a new text box
-        a(0) = Textboxes.Add(Start.X, Start.Y + OffsetY, 0)
-        a(0).Edit.UnderLine = False
-        a(0).TextScale = 1
-        a(0).Text = strTextContent
-        a(0).PlacementType = SolidEdgeFrameworkSupport_VALRETIA.TextPlacementTypeConstants.seTextPlacementBaseline
-        a(0).Edit.Font = "Arial"
-        a(0).Edit.TextSize = dTextSize
+        NewTextBoxes(0) = Textboxes.Add(Start.X, Start.Y + OffsetY, 0)
+        NewTextBoxes(0).Edit.UnderLine = False
+        NewTextBoxes(0).TextScale = 1
+        NewTextBoxes(0).Text = strTextContent
+        NewTextBoxes(0).PlacementType = SolidEdgeFrameworkSupport_VALRETIA.TextPlacementTypeConstants.seTextPlacementBaseline
+        NewTextBoxes(0).Edit.Font = "Arial"
+        NewTextBoxes(0).Edit.TextSize = dTextSize
         ' Position the text box.
-        a(0).SetOrigin(Start.X, Start.Y + OffsetY, 0)
+        NewTextBoxes(0).SetOrigin(Start.X, Start.Y + OffsetY, 0)
 
         ' Insert the text box in the group.
-        oThisGroup.AddToGroup(1, a)
+        oThisGroup.AddToGroup(1, NewTextBoxes)
 
         Dim RangeX2, RangeX1, RangeY2, RangeY1 As Double
         ' Measured after text, font and size are set, so Width reflects the final box.
-        a(0).Range(RangeX1, RangeY1, RangeX2, RangeY2)
+        NewTextBoxes(0).Range(RangeX1, RangeY1, RangeX2, RangeY2)
         Width = RangeX2 - RangeX1
 
-        ToolBase.ReleaseCOM(a(0))
+        ToolBase.ReleaseCOM(NewTextBoxes(0))
         ToolBase.ReleaseCOM(Textboxes)
 
     End Sub
@@ -268,61 +267,61 @@ Friend Module ModuleDrawSymbols
                                         ByRef DeltaX As Double)
 
         Dim RangeX1, RangeX2, RangeY1, RangeY2 As Double
-        Dim a(0 To 1) As SolidEdgeFrameworkSupport_VALRETIA.Point2d
-        Dim b(0 To 1) As SolidEdgeFrameworkSupport_VALRETIA.SurfaceFinishSymbol
+        Dim NewPoints(0 To 1) As SolidEdgeFrameworkSupport_VALRETIA.Point2d
+        Dim NewSymbols(0 To 1) As SolidEdgeFrameworkSupport_VALRETIA.SurfaceFinishSymbol
         Dim Points As SolidEdgeFrameworkSupport_VALRETIA.Points2d
-        Dim Symbol As SolidEdgeFrameworkSupport_VALRETIA.SurfaceFinishSymbols
+        Dim Symbols As SolidEdgeFrameworkSupport_VALRETIA.SurfaceFinishSymbols
 
         Points = ThisSheet.Points2d
-        Symbol = ThisSheet.SurfaceFinishSymbols
+        Symbols = ThisSheet.SurfaceFinishSymbols
         ' The symbol is attached by terminator to this point, and the point joins the group too.
-        a(0) = Points.Add(Start.X, Start.Y)
+        NewPoints(0) = Points.Add(Start.X, Start.Y)
         ' Insert the point in the group.
-        oThisGroup.AddToGroup(1, a)
+        oThisGroup.AddToGroup(1, NewPoints)
 
-        b(0) = Symbol.AddByTerminator(a(0), Start.X, Start.Y, 0, True)
-        b(0).Leader = False
+        NewSymbols(0) = Symbols.AddByTerminator(NewPoints(0), Start.X, Start.Y, 0, True)
+        NewSymbols(0).Leader = False
 
         '' fill data from object
-        b(0).SurfaceFinishSymbol = ThisSymbol.SurfaceFinishSymbol
+        NewSymbols(0).SurfaceFinishSymbol = ThisSymbol.SurfaceFinishSymbol
         ' A sampling length alone goes to Requirements, and a cutoff alone is written as is. Only
         ' when both are present are they written to their own fields.
         If ThisSymbol.SamplingLength = "" Then
             If ThisSymbol.RoughnessWidthCutOff <> "" Then
-                b(0).RoughnessWidthCutOff = ThisSymbol.RoughnessWidthCutOff
+                NewSymbols(0).RoughnessWidthCutOff = ThisSymbol.RoughnessWidthCutOff
             End If
         ElseIf ThisSymbol.RoughnessWidthCutOff = "" Then
-            b(0).Requirements = ThisSymbol.SamplingLength
+            NewSymbols(0).Requirements = ThisSymbol.SamplingLength
         Else
-            b(0).SamplingLength = ThisSymbol.SamplingLength
-            b(0).RoughnessWidthCutOff = ThisSymbol.RoughnessWidthCutOff
+            NewSymbols(0).SamplingLength = ThisSymbol.SamplingLength
+            NewSymbols(0).RoughnessWidthCutOff = ThisSymbol.RoughnessWidthCutOff
         End If
 
         ' Empty strings are not written, leaving those fields as created.
-        If ThisSymbol.ProductionMethod <> "" Then b(0).ProductionMethod = ThisSymbol.ProductionMethod
-        If ThisSymbol.MaximumRoughnessValue <> "" Then b(0).MaximumRoughnessValue = ThisSymbol.MaximumRoughnessValue
-        If ThisSymbol.MinimumRoughnessValue <> "" Then b(0).MinimumRoughnessValue = ThisSymbol.MinimumRoughnessValue
-        If ThisSymbol.MachiningAllowance <> "" Then b(0).MachiningAllowance = ThisSymbol.MachiningAllowance
+        If ThisSymbol.ProductionMethod <> "" Then NewSymbols(0).ProductionMethod = ThisSymbol.ProductionMethod
+        If ThisSymbol.MaximumRoughnessValue <> "" Then NewSymbols(0).MaximumRoughnessValue = ThisSymbol.MaximumRoughnessValue
+        If ThisSymbol.MinimumRoughnessValue <> "" Then NewSymbols(0).MinimumRoughnessValue = ThisSymbol.MinimumRoughnessValue
+        If ThisSymbol.MachiningAllowance <> "" Then NewSymbols(0).MachiningAllowance = ThisSymbol.MachiningAllowance
 
-        b(0).SurfaceLaySymbol = ThisSymbol.SurfaceLaySymbol
+        NewSymbols(0).SurfaceLaySymbol = ThisSymbol.SurfaceLaySymbol
 
         ''-- set to defaultGroup Style for all Symbols
-        b(0).Style.Font = VALRETIATool.ToolOptions.GlobalConfig.Font
-        b(0).Style.Height = VALRETIATool.ToolOptions.GlobalConfig.TextSize
+        NewSymbols(0).Style.Font = VALRETIATool.ToolOptions.GlobalConfig.Font
+        NewSymbols(0).Style.Height = VALRETIATool.ToolOptions.GlobalConfig.TextSize
 
         ' Insert the symbol in the group.
-        oThisGroup.AddToGroup(1, b)
+        oThisGroup.AddToGroup(1, NewSymbols)
 
         ' Measured after style and group insertion, so width and overhang reflect the configured
         ' font and height.
-        b(0).Range(RangeX1, RangeY1, RangeX2, RangeY2)
+        NewSymbols(0).Range(RangeX1, RangeY1, RangeX2, RangeY2)
 
         Width = RangeX2 - RangeX1
         ' For example, Start.X 0.100 and left range edge 0.095 give DeltaX 0.005.
         DeltaX = Start.X - RangeX1
 
         ToolBase.ReleaseCOM(Points)
-        ToolBase.ReleaseCOM(Symbol)
+        ToolBase.ReleaseCOM(Symbols)
 
     End Sub
     ''' <summary>

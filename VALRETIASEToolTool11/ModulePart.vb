@@ -115,9 +115,9 @@ Friend Module ModulePart
         UngekennzOberflaechen = VALRETIA.SolidEdge.Basic.SEProperties.GetDocCustomProperty(objPart, NameUngekennzOberflaechen).Trim
 
         PlaceholderSymbols = New List(Of String)
-        Dim s As String = VALRETIA.SolidEdge.Basic.SEProperties.GetDocCustomProperty(objPart, NamePlaceholderSymbol).Trim
+        Dim PlaceholderText As String = VALRETIA.SolidEdge.Basic.SEProperties.GetDocCustomProperty(objPart, NamePlaceholderSymbol).Trim
         ' The placeholder list holds at most one entry, the whole trimmed property text.
-        If Not String.IsNullOrEmpty(s) Then PlaceholderSymbols.Add(s)
+        If Not String.IsNullOrEmpty(PlaceholderText) Then PlaceholderSymbols.Add(PlaceholderText)
 
         ' Succeeds if either property has a value; ErrorMessage is set only when both are empty.
         If UngekennzOberflaechen <> "" Or PlaceholderSymbols.Count > 0 Then

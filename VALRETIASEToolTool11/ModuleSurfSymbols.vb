@@ -11,7 +11,7 @@ Friend Module ModuleSurfSymbols
                                                             As Dictionary(Of String, SurfFinishSymb)
         Dim oSSymbol As SurfFinishSymb = Nothing
         Dim SurfaceFinishSymbols As SolidEdgeFrameworkSupport_VALRETIA.SurfaceFinishSymbols
-        Dim si As SolidEdgeFrameworkSupport_VALRETIA.SurfaceFinishSymbol
+        Dim SheetSymbol As SolidEdgeFrameworkSupport_VALRETIA.SurfaceFinishSymbol
         Dim AllOberflaechenSymbole As New Dictionary(Of String, SurfFinishSymb)
 
         ''-- Oberflächensymbole holen
@@ -27,19 +27,19 @@ Friend Module ModuleSurfSymbols
 
             For idxSymbol As Integer = 1 To SurfaceFinishSymbols.Count
 
-                si = SurfaceFinishSymbols.Item(idxSymbol)
+                SheetSymbol = SurfaceFinishSymbols.Item(idxSymbol)
 
                 ''' prechecks
-                If si IsNot Nothing Then
+                If SheetSymbol IsNot Nothing Then
                     ' If ReadValues throws, the partly filled oSSymbol is skipped.
                     Try
                         ''-- read the symbol data to a SurfceFinishSymbol (= a simplefied Object)
                         oSSymbol = New SurfFinishSymb
-                        oSSymbol.ReadValues(si)
+                        oSSymbol.ReadValues(SheetSymbol)
                     Catch ex As Exception
                         Continue For
                     Finally
-                        ToolBase.ReleaseCOM(si)
+                        ToolBase.ReleaseCOM(SheetSymbol)
                     End Try
 
                     ''-- és nincs olyanról szó, amelyet el kell hagyni?
@@ -59,7 +59,7 @@ Friend Module ModuleSurfSymbols
 
                     End If
 
-                End If  '' test if si is nothing
+                End If  '' test if SheetSymbol is nothing
             Next
         Catch
         Finally

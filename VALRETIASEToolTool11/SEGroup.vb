@@ -16,7 +16,7 @@ Friend Class SEGroup
 
     Public Function GetSymbolGroupPosition(thisSheet As SolidEdgeDraft_VALRETIA.Sheet) As Point2D
         Dim SESymbolGroups As SolidEdgeFrameworkSupport_VALRETIA.Groups = Nothing
-        Dim thisGroup As Point2D = Nothing
+        Dim GroupPosition As Point2D = Nothing
 
         SESymbolGroups = thisSheet.Groups
 
@@ -28,10 +28,10 @@ Friend Class SEGroup
         For i = SESymbolGroups.Count To 1 Step -1
             Try
                 If SESymbolGroups.Item(i).UserDefinedName = _GroupName Then
-                    thisGroup = New Point2D
-                    ' The first two Range outputs go into thisGroup as the group's minimum corner.
+                    GroupPosition = New Point2D
+                    ' The first two Range outputs go into GroupPosition as the group's minimum corner.
                     ' Nothing is returned when no group matches.
-                    SESymbolGroups.Item(i).Range(thisGroup.X, thisGroup.Y, RangeMaxX, RangeMaxY)
+                    SESymbolGroups.Item(i).Range(GroupPosition.X, GroupPosition.Y, RangeMaxX, RangeMaxY)
                     Exit For
                 End If
             Catch ex As Exception
@@ -41,7 +41,7 @@ Friend Class SEGroup
 
         ToolBase.ReleaseCOM(SESymbolGroups)
 
-        Return thisGroup
+        Return GroupPosition
 
     End Function
 
