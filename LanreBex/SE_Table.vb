@@ -412,30 +412,30 @@ Friend Class SE_Table
     Public Sub DeleteTable(ByRef ThisSheet As Sheet)
         If ThisSheet Is Nothing Then Exit Sub
         Dim TableLayer As New SE_Layers(Of MyDraftLayer)(ThisSheet)
-        Dim ss As DraftTextBoxes
+        Dim TableTextBoxes As DraftTextBoxes
         Dim tLayer As Layer = Nothing
-        Dim Lang As String
+        Dim SearchLayerName As String
         Dim SE_TableGroup As Group
         Dim gGroups As Groups
         Dim SearchGroupName As String
         Dim i As Integer
         Dim j As Integer
 
-        ss = ThisSheet.TextBoxes
+        TableTextBoxes = ThisSheet.TextBoxes
 
         'Deleten des Textbox-Layers, wenn alle Textboxen vorher gekillt werden
-        For Each Lang In _SingleLangLayerNames
-            tLayer = TableLayer.LookupByName(ThisSheet, Lang)
+        For Each SearchLayerName In _SingleLangLayerNames
+            tLayer = TableLayer.LookupByName(ThisSheet, SearchLayerName)
             If tLayer IsNot Nothing Then
                 Try
                     tLayer.Show = True
-                    ClearTable(ss, tLayer)
+                    ClearTable(TableTextBoxes, tLayer)
                     If tLayer.IsEmpty Then tLayer.Delete()
                 Catch ex As Exception
                 End Try
             End If
         Next
-        ToolBase.ReleaseCOM(ss)
+        ToolBase.ReleaseCOM(TableTextBoxes)
 
         'Deleten der Gruppe
         gGroups = ThisSheet.Groups
@@ -447,14 +447,14 @@ Friend Class SE_Table
                     ' DrawTableAndGroup creates the group with Locatable = False. This is undone
                     ' before the group's text boxes and the group itself are deleted.
                     SE_TableGroup.Locatable = True
-                    ss = SE_TableGroup.TextBoxes
-                    If ss.Count > 0 Then
+                    TableTextBoxes = SE_TableGroup.TextBoxes
+                    If TableTextBoxes.Count > 0 Then
                         'Alle Textboxen löschen, damit nur die Gruppe und löschbar übrigbleibt
-                        For j = ss.Count To 1 Step -1
-                            ss.Item(j).Delete()
+                        For j = TableTextBoxes.Count To 1 Step -1
+                            TableTextBoxes.Item(j).Delete()
                         Next
                     End If
-                    ToolBase.ReleaseCOM(ss)
+                    ToolBase.ReleaseCOM(TableTextBoxes)
                     Try
                         SE_TableGroup.Delete()
                         SE_TableGroup = Nothing
@@ -471,7 +471,7 @@ Friend Class SE_Table
         ToolBase.ReleaseCOM(gGroups)
 
         'Layer und Objektvariable freigeben
-        ToolBase.ReleaseCOM(ss)
+        ToolBase.ReleaseCOM(TableTextBoxes)
         ToolBase.ReleaseCOM(tLayer)
         tLayer = Nothing
     End Sub
@@ -536,7 +536,7 @@ Friend Class SE_Table
         If ThisSheet Is Nothing Then Exit Sub
         Dim HeaderOnBottom As Boolean = False
         Dim TableLayers As New SE_Layers(Of MyDraftLayer)(ThisSheet)
-        Dim TableGroup As Groups
+        Dim SheetGroups As Groups
         Dim SE_TableGroup As Group
         Dim StartX2 As Double
         Dim StartY2 As Double
@@ -545,7 +545,7 @@ Friend Class SE_Table
         Dim i As Integer
 
         TableLayers.PushLayers()
-        TableGroup = Nothing
+        SheetGroups = Nothing
         SE_TableGroup = Nothing
 
         'Gruppe mit Zeilen einfügen oder gefundene Gruppe löschen
@@ -566,10 +566,10 @@ Friend Class SE_Table
             End If
             TableLayers.PopLayers(ThisSheet)
             'neue Gruppe mit translation erstellen
-            TableGroup = ThisSheet.Groups
+            SheetGroups = ThisSheet.Groups
             Try
                 ' If the group cannot be created, nothing is drawn for this language.
-                SE_TableGroup = TableGroup.Add(GroupName)
+                SE_TableGroup = SheetGroups.Add(GroupName)
                 'Gruppe sperren (is schon gesperrt, wenn hier angekommen wird)
                 SE_TableGroup.Locatable = False
             Catch ex As Exception
@@ -592,9 +592,9 @@ Friend Class SE_Table
                 If Not TableLayers.ActivateLayer(ThisSheet, Language) Then Exit Sub
             End If
             'SE_Table-Gruppe muss vorhanden sein -> finden (kann über Layer (nicht .SemanticType) abgefragt werden)
-            TableGroup = ThisSheet.Groups
-            For i = 1 To TableGroup.Count      'hier kann nicht mit einer Sprache angefangen werden, wegen dem sprachlichen Mix mit deutsch
-                SE_TableGroup = TableGroup.Item(i)
+            SheetGroups = ThisSheet.Groups
+            For i = 1 To SheetGroups.Count      'hier kann nicht mit einer Sprache angefangen werden, wegen dem sprachlichen Mix mit deutsch
+                SE_TableGroup = SheetGroups.Item(i)
                 If SE_TableGroup.UserDefinedName.ToLower = GroupName.ToLower Then Exit For
                 ToolBase.ReleaseCOM(SE_TableGroup)
             Next
@@ -647,7 +647,7 @@ Friend Class SE_Table
 
         'Layer freigeben
         TableLayers.PopLayers(ThisSheet)
-        ToolBase.ReleaseCOM(TableGroup)
+        ToolBase.ReleaseCOM(SheetGroups)
         ToolBase.ReleaseCOM(SE_TableGroup)
     End Sub
 
@@ -663,7 +663,7 @@ Friend Class SE_Table
         Dim TableHeaderOnBottom As Boolean = False
         Dim TableLayers As New SE_Layers(Of MyDraftLayer)(ThisSheet)
         Dim SELayer As Layer
-        Dim ss As DraftTextBoxes
+        Dim TableTextBoxes As DraftTextBoxes
         Dim StartX2 As Double
         Dim StartY2 As Double
         Dim LineDelta As Double
@@ -671,16 +671,16 @@ Friend Class SE_Table
         Dim Row As RowInfo
 
         TableLayers.PushLayers()
-        ss = Nothing
-        'ss ist nothing, wenn noch kein Layer vorhanden ist und es erstmals gezeichnet wird.
+        TableTextBoxes = Nothing
+        'TableTextBoxes ist nothing, wenn noch kein Layer vorhanden ist und es erstmals gezeichnet wird.
 
         'Layer für Tabelle aktualisieren
         If TableLayers.ActivateLayer(ThisSheet, LayerName) Then    'lösche alle Objekte auf dem Tabelle-Layer (alle = Text und Gruppen)
-            ss = ThisSheet.TextBoxes
+            TableTextBoxes = ThisSheet.TextBoxes
             SELayer = TableLayers.LookupByName(ThisSheet, LayerName)
-            'ss sind nur nothing, wenn es den tableLayer noch nicht gibt.
-            ClearTable(ss, SELayer)
-            ToolBase.ReleaseCOM(ss)
+            'TableTextBoxes sind nur nothing, wenn es den tableLayer noch nicht gibt.
+            ClearTable(TableTextBoxes, SELayer)
+            ToolBase.ReleaseCOM(TableTextBoxes)
             ToolBase.ReleaseCOM(SELayer)
         Else
             TableLayers.Add(ThisSheet, LayerName)
@@ -723,7 +723,7 @@ Friend Class SE_Table
         'Layer loslassen
         TableLayers.PopLayers(ThisSheet)
         ToolBase.ReleaseCOM(SELayer)
-        ToolBase.ReleaseCOM(ss)
+        ToolBase.ReleaseCOM(TableTextBoxes)
     End Sub
 
 #End Region
@@ -791,7 +791,7 @@ Friend Class SE_Table
     ''' boxes are added to it; with Nothing they stay loose on the active layer.
     ''' </summary>
     Private Sub ZeichneKopfzeile(ThisSheet As Sheet, ElementsGroup As Group, XPos As Double, YPos As Double, XPositiveDirection As Boolean)
-        Dim ss As DraftTextBoxes = ThisSheet.TextBoxes
+        Dim TableTextBoxes As DraftTextBoxes = ThisSheet.TextBoxes
         Dim X As Double
         Dim Y As Double
         Dim i As Integer
@@ -806,10 +806,10 @@ Friend Class SE_Table
             For i = 0 To ColumnCount - 1
                 If Headers(i).Show Then
                     If UseSecondHeaderLine Then    '2 Lines
-                        HeaderTextboxGroup = TextBox2Languages(ss, X, Y, Headers(i).Text, Headers(i).SecondText, Headers(i).Width, HeaderHeight, SecondHeaderHeight, TextHorizontalAlignmentConstants.seTextHorizontalAlignmentLeft)
+                        HeaderTextboxGroup = TextBox2Languages(TableTextBoxes, X, Y, Headers(i).Text, Headers(i).SecondText, Headers(i).Width, HeaderHeight, SecondHeaderHeight, TextHorizontalAlignmentConstants.seTextHorizontalAlignmentLeft)
                         GrpTextBoxes.AddRange(HeaderTextboxGroup)
                     Else    '1 Line
-                        GrpTextBoxes.Add(TextNormal(ss, X, Y, Headers(i).Text, Headers(i).Width, HeaderHeight, TextHorizontalAlignmentConstants.seTextHorizontalAlignmentLeft))
+                        GrpTextBoxes.Add(TextNormal(TableTextBoxes, X, Y, Headers(i).Text, Headers(i).Width, HeaderHeight, TextHorizontalAlignmentConstants.seTextHorizontalAlignmentLeft))
                     End If
                     X += Headers(i).Width
                 End If
@@ -820,10 +820,10 @@ Friend Class SE_Table
                 If Headers(i).Show Then
                     X -= Headers(i).Width
                     If UseSecondHeaderLine Then    '2 Lines
-                        HeaderTextboxGroup = TextBox2Languages(ss, X, Y, Headers(i).Text, Headers(i).SecondText, Headers(i).Width, HeaderHeight, SecondHeaderHeight, TextHorizontalAlignmentConstants.seTextHorizontalAlignmentLeft)
+                        HeaderTextboxGroup = TextBox2Languages(TableTextBoxes, X, Y, Headers(i).Text, Headers(i).SecondText, Headers(i).Width, HeaderHeight, SecondHeaderHeight, TextHorizontalAlignmentConstants.seTextHorizontalAlignmentLeft)
                         GrpTextBoxes.AddRange(HeaderTextboxGroup)
                     Else    '1 Line
-                        GrpTextBoxes.Add(TextNormal(ss, X, Y, Headers(i).Text, Headers(i).Width, HeaderHeight, TextHorizontalAlignmentConstants.seTextHorizontalAlignmentLeft))
+                        GrpTextBoxes.Add(TextNormal(TableTextBoxes, X, Y, Headers(i).Text, Headers(i).Width, HeaderHeight, TextHorizontalAlignmentConstants.seTextHorizontalAlignmentLeft))
                     End If
                 End If
             Next i
@@ -862,7 +862,7 @@ Friend Class SE_Table
     ''' cell uses the row's own Height and its own alignment.
     ''' </summary>
     Private Sub ZeichneDatenZeile(ThisSheet As Sheet, ElementsGroup As Group, Row As RowInfo, XPos As Double, YPos As Double, XPositiveDirection As Boolean)
-        Dim ss As DraftTextBoxes = ThisSheet.TextBoxes
+        Dim TableTextBoxes As DraftTextBoxes = ThisSheet.TextBoxes
         Dim GrpTextBoxes As New List(Of TextBox)
         Dim X, Y As Double
         Dim i As Integer
@@ -876,9 +876,9 @@ Friend Class SE_Table
             For i = 0 To Row.RowCells.Count - 1
                 If Headers(i).Show Then
                     If Row.RowCells(i).IsHalf Then
-                        GrpTextBoxes.Add(TextHalbe(ss, X, Y, Row.RowCells(i).Text, Headers(i).Width, Row.Height, Row.RowCells(i).TextHAlign))
+                        GrpTextBoxes.Add(TextHalbe(TableTextBoxes, X, Y, Row.RowCells(i).Text, Headers(i).Width, Row.Height, Row.RowCells(i).TextHAlign))
                     Else
-                        GrpTextBoxes.Add(TextNormal(ss, X, Y, Row.RowCells(i).Text, Headers(i).Width, Row.Height, Row.RowCells(i).TextHAlign))
+                        GrpTextBoxes.Add(TextNormal(TableTextBoxes, X, Y, Row.RowCells(i).Text, Headers(i).Width, Row.Height, Row.RowCells(i).TextHAlign))
                     End If
                     X += Headers(i).Width
                 End If
@@ -889,9 +889,9 @@ Friend Class SE_Table
                 If Headers(i).Show Then
                     X -= Headers(i).Width
                     If Row.RowCells(i).IsHalf Then
-                        GrpTextBoxes.Add(TextHalbe(ss, X, Y, Row.RowCells(i).Text, Headers(i).Width, Row.Height, Row.RowCells(i).TextHAlign))
+                        GrpTextBoxes.Add(TextHalbe(TableTextBoxes, X, Y, Row.RowCells(i).Text, Headers(i).Width, Row.Height, Row.RowCells(i).TextHAlign))
                     Else
-                        GrpTextBoxes.Add(TextNormal(ss, X, Y, Row.RowCells(i).Text, Headers(i).Width, Row.Height, Row.RowCells(i).TextHAlign))
+                        GrpTextBoxes.Add(TextNormal(TableTextBoxes, X, Y, Row.RowCells(i).Text, Headers(i).Width, Row.Height, Row.RowCells(i).TextHAlign))
                     End If
                 End If
             Next i

@@ -30,7 +30,7 @@ Module TolTabelle
 	Public FoundSheetOptions As Boolean = False
 	Public SheetName As String = ""
 	Public FoundBackgroundSheetOptions As Boolean = False
-	Public BackgroudSheetName As String = ""
+	Public BackgroundSheetName As String = ""
 
     Public Sub InitObjects(ByVal TCmd As CommandHandler)
         ' Toleranztabelle wird vorbereitet
@@ -189,11 +189,11 @@ Module TolTabelle
                             SaveLocation = PasTabSaveLocation.OnSheet
                             GetSavedPassTabAttributes = TolTablePreferences.ReadPasTabAttributes(_CurrentSheet)
                         End If
-                        BackgroudSheetName = ""
+                        BackgroundSheetName = ""
                         If _CurrentSheet.BackgroundVisible Then
                             BkgSheet = _CurrentSheet.Background
                             If Not BkgSheet Is Nothing Then
-                                BackgroudSheetName = BkgSheet.Name
+                                BackgroundSheetName = BkgSheet.Name
                                 FoundBackgroundSheetOptions = TolTablePreferences.HasPasTabAttributes(BkgSheet)
                                 ' Settings on the sheet take precedence, and the background sheet
                                 ' is only read when the sheet has none.
@@ -295,7 +295,7 @@ Module TolTabelle
         TabAttributes.LineHeightWPF = CorrectRowHeight(TabAttributes)
     End Sub
 
-    Public Sub CorrectColWiths(ByVal PasTabAttr As TolTableProperties, _
+    Public Sub CorrectColWidths(ByVal PasTabAttr As TolTableProperties, _
                                ByVal HeaderTexts As List(Of String))
         ' Feldbreiten korrigieren, falls NotNeeded angeschaltet ist
         PasTabAttr.BreiteMassWPF = CorrectColWidth(PasTabAttr, HeaderTexts(0), PasTabAttr.BreiteMassWPF)
